@@ -666,6 +666,7 @@ Public Class Form1
                                 pozycja.KodTowaru = _towar.KodTowaru
                                 pozycja.Nazwa = _towar.Nazwa
                                 pozycja.StawkaVAT = _towar.StawkaVAT
+                                pozycja.StawkaVAT_FLAGA = _towar.StawkaVAT_FLAGA
                             Else
                                 pozycja.JM = JK_Bibliotekax_4.JK_Form_Mapowanie_Module.Oddaj_Mapowanie_JM(col(9).Trim, "szt", "Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", "PCE^SZT#L^LITR#L.^LITR", False)
                                 pozycja.KodTowaru = col(2).Trim
