@@ -130,9 +130,9 @@ Public Module JK_Struktury
             ''' </summary>
             Public Sub Nazwa_rozbij_na_123(_Nazwa As String)
                 Nazwa = _Nazwa
-                Nazwa1 = Mid(_Nazwa, 1, 50)
-                Nazwa2 = Mid(_Nazwa, 51, 50)
-                Nazwa3 = Mid(_Nazwa, 101, 50)
+                Nazwa1 = Mid(_Nazwa, 1, 50).Trim
+                Nazwa2 = Mid(_Nazwa, 51, 50).Trim
+                Nazwa3 = Mid(_Nazwa, 101, 50).Trim
             End Sub
         End Class
 
