@@ -14,9 +14,9 @@ Public Module Module_Konfiguracja
 
         Public Sub New()
             Text = "Opcje"
-            Size = New Size(640, 360)
-            StartPosition = FormStartPosition.CenterParent
-            Dim wiersze As New TableLayoutPanel With {.Dock = DockStyle.Fill, .ColumnCount = 2, .AutoScroll = True}
+            Size = New Size(720, 320)
+            StartPosition = FormStartPosition.CenterScreen
+            Dim wiersze As New TableLayoutPanel With {.Dock = DockStyle.Top, .ColumnCount = 2, .AutoSize = True}
             For Each p In MyApp_Par_Dodatkowe.Parametry
                 Dim wartosc = Rejestr_Odczytaj(p.Nazwa).ToString()
                 Dim pole As Control
