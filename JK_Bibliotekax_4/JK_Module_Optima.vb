@@ -21,7 +21,7 @@ Public Module JK_Module_Optima
 
     ''' <summary>
     ''' Adds in the session a contractor made from the payer: code, the three name lines, country and NIP,
-    ''' address. The session's Save writes it. The further arguments are taken and not used.
+    ''' address. The session's Save writes it. The login and the further arguments are taken and not used.
     ''' </summary>
     Public Function JK_OPT_Dodaj_KNT(_Login As CDNBase.Login, _Sesja As CDNBase.AdoSession, _Platnik As JK_Struktury.Dokument_HA_Class.Platnik_HA, ParamArray _Opcje() As Object) As CDNHeal.Kontrahent
         Dim k As CDNHeal.Kontrahent = _Sesja.CreateObject("CDN.Kontrahenci").AddNew()
