@@ -121,8 +121,15 @@ Namespace CDNBase
         End Sub
 
         Public Function Item(_Filtr As String) As Object
-            Dim t = AdoSession.Wybierz("SELECT * FROM " & Tabela & " WHERE " & _Filtr)
-            If t.Rows.Count = 0 Then Throw New Exception("Nie znaleziono w " & Tabela & ": " & _Filtr)
+            Return Znajdz(_Filtr)
+        End Function
+
+        ''' <summary>
+        ''' Item with the values of the filter as the parameters @p0, @p1, ...
+        ''' </summary>
+        Friend Function Znajdz(_Filtr As String, ParamArray wartosci() As Object) As Obiekt
+            Dim t = AdoSession.Wybierz("SELECT * FROM " & Tabela & " WHERE " & _Filtr, wartosci)
+            If t.Rows.Count = 0 Then Throw New Exception("Nie znaleziono w " & Tabela & ": " & _Filtr & " " & String.Join(", ", wartosci))
             Dim o As Obiekt = Activator.CreateInstance(Typ)
             o.Wczytaj(t.Rows(0))
             Return o

@@ -102,10 +102,7 @@ Namespace CDNHlmn
                 Return Towar?.Kod
             End Get
             Set(value As String)
-                Dim t = AdoSession.Wybierz("SELECT * FROM cdn.Towary WHERE Twr_Kod = @p0", value)
-                If t.Rows.Count = 0 Then Throw New Exception("Nie znaleziono towaru: " & value)
-                Towar = New CDNTwrb1.Towar
-                Towar.Wczytaj(t.Rows(0))
+                Towar = New CDNTwrb1.Towary(Nothing).Znajdz("Twr_Kod = @p0", value)
                 TowarNazwa = Towar.Nazwa
             End Set
         End Property
