@@ -218,9 +218,9 @@ Public Class Form1
                             For Each p In m.Pozycje
 
                                 ' The element is added before the product is resolved. If both
-                                ' lookup and creation fail, only the inner message is logged and
-                                ' the element stays without a product. The document is withheld
-                                ' from saving only when an exception reaches the outer Catch.
+                                ' lookup and creation fail, the element stays without a product
+                                ' and the document is withheld from saving, as it is when an
+                                ' exception reaches the outer Catch.
                                 Dim el As CDNHlmn.ElementHaMagClass = .Elementy.AddNew
                                 Try
                                     Dim xTowar As New CDNTwrb1.Towar
@@ -280,6 +280,7 @@ Public Class Form1
 
                                         Catch ex_6 As Exception
                                             JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("#PBłąd! zakładania towaru: " & p.KodTowaru & " => " & ex_6.Message, False, "", False, False)
+                                            Czy_Zapisac_Dokument = False
                                         End Try
                                     End Try
                                     ' The VAT rate and flag from the file override those of the
