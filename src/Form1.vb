@@ -564,10 +564,11 @@ Public Class Form1
                             End If
                         Catch ex As Exception
                             JK_Bibliotekax_4.Module_JK_Funkcje.oo()
+                            Continue For
 
                         End Try
-                        ' The product is added even when a column failed to parse, keeping
-                        ' whatever fields were set before the exception.
+                        ' A product whose column failed to parse is not added, so the lines
+                        ' that name it take unit and rate from the line itself.
                         Plik_Towarow.DodajTowar(Fv)
                     Next
                     Application.DoEvents()
