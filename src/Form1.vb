@@ -609,7 +609,8 @@ Public Class Form1
 
                     Dim p_dokument As New JK_Bibliotekax_4.JK_Struktury.Dokument_HA_Class
                     ' A failing header field ends this Try and leaves the later fields at their
-                    ' defaults, but the document and its lines are still added below.
+                    ' defaults. Before the number is set (payer, dates, number) it is a structure
+                    ' error of the file; after it, the document and its lines are still added below.
                     Try
                         p_dokument.Typ_Dokumentu = Naglo(0).Trim
                         p_dokument.Platnik.Kod = Naglo(11).Trim
@@ -637,6 +638,7 @@ Public Class Form1
 
                     Catch ex As Exception
                         JK_Bibliotekax_4.Module_JK_Funkcje.oo()
+                        If IsNothing(p_dokument.NumerPelny) Then Throw
                     End Try
 
                     Dim startcontent As Integer = InStr(_bb, "[ZAWARTOSC]")
