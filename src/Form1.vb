@@ -73,7 +73,7 @@ Public Class Form1
 
         Dim dane As DataTable = JK_Bibliotekax_4.Module_JK_Tabele.Tabela_Select("Fir_Wartosc", "cdn.Firma", "fir_numer=1494", "", False, 0)
         If dane.Rows.Count > 0 Then
-            sprawdzanie_NIP = CType(IIf(dane.Rows(0).Item("Fir_Wartosc") = "1", True, False), Boolean)
+            sprawdzanie_NIP = (dane.Rows(0).Item("Fir_Wartosc") = "1")
         End If
 
         _load = False
@@ -225,7 +225,7 @@ Public Class Form1
                                 Try
                                     Dim xTowar As New CDNTwrb1.Towar
                                     Try
-                                        xTowar = CType(T.Item(" Twr_Kod = '" & Replace(p.KodTowaru.Trim, "'", "''") & "'"), CDNTwrb1.Towar)
+                                        xTowar = T.Item(" Twr_Kod = '" & Replace(p.KodTowaru.Trim, "'", "''") & "'")
 
                                         JK_Bibliotekax_4.Module_Form_Status.Form_Status_Dodaj_Opis("                          dodaję pozycję (nazwa): " & p.Nazwa & " ilość: " & p.Ilosc & " cena: " & p.CenaWWD, False, "", False, False)
 
@@ -259,12 +259,12 @@ Public Class Form1
 
                                             Dim xTowary As CDNTwrb1.Towary = nt.CreateObject("CDN.Towary")
                                             Dim newTowar As New CDNTwrb1.Towar
-                                            newTowar = CType(xTowary.AddNew(), CDNTwrb1.Towar)
+                                            newTowar = xTowary.AddNew()
                                             newTowar.Kod = p.KodTowaru.Trim
                                             newTowar.Nazwa = p.Nazwa.Trim
 
-                                            newTowar.Stawka = CType(p.StawkaVAT, Decimal)
-                                            newTowar.StawkaZak = CType(p.StawkaVAT, Decimal)
+                                            newTowar.Stawka = p.StawkaVAT
+                                            newTowar.StawkaZak = p.StawkaVAT
                                             newTowar.Flaga = p.StawkaVAT_FLAGA
                                             newTowar.FlagaZak = p.StawkaVAT_FLAGA
                                             newTowar.Produkt = 0
@@ -285,7 +285,7 @@ Public Class Form1
                                     End Try
                                     ' The VAT rate and flag from the file override those of the
                                     ' found or newly created product on every line.
-                                    el.Stawka = CType(p.StawkaVAT, Decimal)
+                                    el.Stawka = p.StawkaVAT
                                     el.Flaga = p.StawkaVAT_FLAGA
 
                                     JK_Bibliotekax_4.Module_JK_Funkcje.oo()
@@ -506,7 +506,7 @@ Public Class Form1
                     ' shorter than 30 characters after trimming are dropped, which removes blank
                     ' lines and marker lines; a real record shorter than that is dropped too.
                     For k = (rows.Count - 1) To 0 Step -1
-                        If CType(rows.Item(k), Object).Trim.Length < 30 Then rows.RemoveAt(k)
+                        If rows.Item(k).Trim.Length < 30 Then rows.RemoveAt(k)
                     Next
 
                     For Each row As String In rows
@@ -647,7 +647,7 @@ Public Class Form1
                     rows.AddRange(lp.Split(vbCrLf))
 
                     For k = (rows.Count - 1) To 0 Step -1
-                        If DirectCast(rows.Item(k), Object).Trim.Length < 30 Then rows.RemoveAt(k)
+                        If rows.Item(k).Trim.Length < 30 Then rows.RemoveAt(k)
                     Next
 
 
