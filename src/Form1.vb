@@ -124,8 +124,6 @@ Public Class Form1
                             .Rodzaj = 302100
                             .TypDokumentu = 302
 
-                            Dim n As String = m.Platnik.Nip_Pelny
-
 
                             Dim xpodmiot As CDNHeal.Kontrahent
 
@@ -223,7 +221,7 @@ Public Class Form1
                                 ' exception reaches the outer Catch.
                                 Dim el As CDNHlmn.ElementHaMagClass = .Elementy.AddNew
                                 Try
-                                    Dim xTowar As New CDNTwrb1.Towar
+                                    Dim xTowar As CDNTwrb1.Towar
                                     Try
                                         xTowar = T.Item(" Twr_Kod = '" & Replace(p.KodTowaru.Trim, "'", "''") & "'")
 
@@ -258,8 +256,7 @@ Public Class Form1
                                             Dim nt As Object = Module_OPT.JK_OPT_Login.CreateSession
 
                                             Dim xTowary As CDNTwrb1.Towary = nt.CreateObject("CDN.Towary")
-                                            Dim newTowar As New CDNTwrb1.Towar
-                                            newTowar = xTowary.AddNew()
+                                            Dim newTowar As CDNTwrb1.Towar = xTowary.AddNew()
                                             newTowar.Kod = p.KodTowaru.Trim
                                             newTowar.Nazwa = p.Nazwa.Trim
 
@@ -386,13 +383,6 @@ Public Class Form1
         tbl_Faktury = New ArrayList
 
 
-        Dim _Dokumnety_do_odczytania As New ArrayList
-
-
-        _Dokumnety_do_odczytania.AddRange(_Przychodowe)
-        _Dokumnety_do_odczytania.AddRange(_Rozchodowe)
-
-
         JK_Bibliotekax_4.Module_JK_Funkcje.oo()
 
         If OpenFileDialog1.FileName <> "*.epp" Then
@@ -401,7 +391,6 @@ Public Class Form1
                 ' 1250
                 Dim utf As System.Text.Encoding = System.Text.Encoding.GetEncoding("Windows-1250")
                 Dim plik_txt As String = ""
-                Dim plik_txt_tmp As String = ""
                 Using MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(OpenFileDialog1.FileName, utf)
 
                     MyReader.TextFieldType = FileIO.FieldType.Delimited
@@ -420,7 +409,7 @@ Public Class Form1
                             ' line feeds inside quoted fields become spaces, and fields are joined
                             ' with "^". Later parsing splits on "^" by position, so a "^" inside a
                             ' field value would shift every later column index of that record.
-                            plik_txt_tmp &= Join(currentRow, "^").Replace(vbCr, "").Replace(vbLf, " ") & vbCrLf
+                            plik_txt &= Join(currentRow, "^").Replace(vbCr, "").Replace(vbLf, " ") & vbCrLf
                         Catch ex As Microsoft.VisualBasic.FileIO.MalformedLineException
                             ' A malformed line is reported and skipped, and reading continues with
                             ' the next one.
@@ -435,7 +424,6 @@ Public Class Form1
                         End If
                     End While
                 End Using
-                plik_txt = plik_txt_tmp
                 plik_txt = plik_txt.Replace(vbCr & vbCr & vbLf, " ")
                 Subiekt_EPP(plik_txt)
 
@@ -467,23 +455,6 @@ Public Class Form1
         JK_Progres.Label.Text = "Wczytywanie danych..."
         System.Windows.Forms.Application.DoEvents()
         Try
-            Dim Wczytane_Towary As New ArrayList
-            Dim Wczytane_Naglowek_Towary As New ArrayList
-            Dim typ_pliku() As String = {}
-
-
-            Dim czy_zawiera_towary As Boolean = False
-
-            Dim Wczytane_Dokumenty As New ArrayList
-            Dim Wczytane_Naglowki_Dokumenty As New ArrayList
-
-
-            Dim Wczytane_Dełoguj As New ArrayList
-            Dim Wczytane_Dokumenty_Posortowane As New ArrayList
-
-
-
-
             Dim _Dokumnety_do_odczytania As New ArrayList
             _Dokumnety_do_odczytania.AddRange(_Rozchodowe)
             ' Piece 0 is everything before the first header marker. Every later piece starts with
@@ -587,11 +558,6 @@ Public Class Form1
             ' with double quotes removed. It is shared by every document in the file.
             _Magazyn_Z = naglowkov1(11).Trim.Replace(Chr(34), "").Trim
 
-
-            Dim nag_Dokumenty As Object
-
-
-            nag_Dokumenty = naglowki(1)
 
 
             pDokumenty_HA = New JK_Bibliotekax_4.JK_Struktury.Dokumenty_HA_Class
