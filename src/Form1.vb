@@ -389,9 +389,9 @@ Public Class Form1
             JK_Progres_Pokaz_Center_Form(Me, JK_Progres)
             Try
                 ' 1250
-                Dim utf As System.Text.Encoding = System.Text.Encoding.GetEncoding("Windows-1250")
+                Dim kodowanie As System.Text.Encoding = System.Text.Encoding.GetEncoding("Windows-1250")
                 Dim plik_txt As String = ""
-                Using MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(OpenFileDialog1.FileName, utf)
+                Using MyReader As New Microsoft.VisualBasic.FileIO.TextFieldParser(OpenFileDialog1.FileName, kodowanie)
 
                     MyReader.TextFieldType = FileIO.FieldType.Delimited
                     MyReader.Delimiters = New String() {","}
@@ -483,26 +483,26 @@ Public Class Form1
                     For Each row As String In rows
                         Dim col As String() = row.Split("^")
 
-                        Dim Fv As New JK_Bibliotekax_4.JK_Struktury.Towary_Class.Towar_Class
+                        Dim towar As New JK_Bibliotekax_4.JK_Struktury.Towary_Class.Towar_Class
 
 
                         Try
                             If col(0) = 1 Then
-                                Fv.TwrTyp = JK_Bibliotekax_4.JK_Struktury.Towary_Class.Towar_TwrTyp.Towar
+                                towar.TwrTyp = JK_Bibliotekax_4.JK_Struktury.Towary_Class.Towar_TwrTyp.Towar
                             Else
-                                Fv.TwrTyp = JK_Bibliotekax_4.JK_Struktury.Towary_Class.Towar_TwrTyp.Usługa
+                                towar.TwrTyp = JK_Bibliotekax_4.JK_Struktury.Towary_Class.Towar_TwrTyp.Usługa
                             End If
 
-                            Fv.EAN = col(3).Trim
+                            towar.EAN = col(3).Trim
 
-                            Fv.JM = JK_Bibliotekax_4.JK_Form_Mapowanie_Module.Oddaj_Mapowanie_JM(col(9).Trim, "szt", "Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", "PCE^SZT#L^LITR#L.^LITR", False)
+                            towar.JM = JK_Bibliotekax_4.JK_Form_Mapowanie_Module.Oddaj_Mapowanie_JM(col(9).Trim, "szt", "Mapowanie JM <PCE^SZT#L^LITR#L.^LITR>", "PCE^SZT#L^LITR#L.^LITR", False)
 
 
-                            Fv.KodTowaru = col(1).Trim
-                            Fv.Nazwa = col(4).Trim
-                            Fv.NrKatalogowy = col(2).Trim
-                            Fv.Opis = col(5).Trim
-                            Fv.PKWIU = col(8).Trim
+                            towar.KodTowaru = col(1).Trim
+                            towar.Nazwa = col(4).Trim
+                            towar.NrKatalogowy = col(2).Trim
+                            towar.Opis = col(5).Trim
+                            towar.PKWIU = col(8).Trim
 
 
                             ' Column 11 holds the rate. Zero or more is a real rate, -1 maps to no
@@ -512,23 +512,23 @@ Public Class Form1
                             ' relies on the current culture using a comma as the decimal
                             ' separator.
                             If col(11).Trim >= 0 Then
-                                Fv.StawkaVAT = col(11).Trim.Replace(".", ",")
-                                Fv.StawkaVAT_FLAGA = JK_Bibliotekax_4.JK_Struktury.StawkaVAT_Flaga_Enum.VAT
+                                towar.StawkaVAT = col(11).Trim.Replace(".", ",")
+                                towar.StawkaVAT_FLAGA = JK_Bibliotekax_4.JK_Struktury.StawkaVAT_Flaga_Enum.VAT
                             ElseIf col(11).Trim = -1 Then
-                                Fv.StawkaVAT = 0
-                                Fv.StawkaVAT_FLAGA = JK_Bibliotekax_4.JK_Struktury.StawkaVAT_Flaga_Enum.BrakVAT
+                                towar.StawkaVAT = 0
+                                towar.StawkaVAT_FLAGA = JK_Bibliotekax_4.JK_Struktury.StawkaVAT_Flaga_Enum.BrakVAT
                             ElseIf col(11).Trim = -2 Then
-                                Fv.StawkaVAT = 0
-                                Fv.StawkaVAT_FLAGA = JK_Bibliotekax_4.JK_Struktury.StawkaVAT_Flaga_Enum.ZW
+                                towar.StawkaVAT = 0
+                                towar.StawkaVAT_FLAGA = JK_Bibliotekax_4.JK_Struktury.StawkaVAT_Flaga_Enum.ZW
                             ElseIf col(11).Trim = -3 Then
-                                Fv.StawkaVAT = 0
-                                Fv.StawkaVAT_FLAGA = JK_Bibliotekax_4.JK_Struktury.StawkaVAT_Flaga_Enum.ZW
+                                towar.StawkaVAT = 0
+                                towar.StawkaVAT_FLAGA = JK_Bibliotekax_4.JK_Struktury.StawkaVAT_Flaga_Enum.ZW
                             ElseIf col(11).Trim = -4 Then
-                                Fv.StawkaVAT = 0
-                                Fv.StawkaVAT_FLAGA = JK_Bibliotekax_4.JK_Struktury.StawkaVAT_Flaga_Enum.ZW
+                                towar.StawkaVAT = 0
+                                towar.StawkaVAT_FLAGA = JK_Bibliotekax_4.JK_Struktury.StawkaVAT_Flaga_Enum.ZW
                             ElseIf col(11).Trim = -5 Then
-                                Fv.StawkaVAT = 0
-                                Fv.StawkaVAT_FLAGA = JK_Bibliotekax_4.JK_Struktury.StawkaVAT_Flaga_Enum.ZW
+                                towar.StawkaVAT = 0
+                                towar.StawkaVAT_FLAGA = JK_Bibliotekax_4.JK_Struktury.StawkaVAT_Flaga_Enum.ZW
                             Else
                                 JK_Bibliotekax_4.Module_JK_Funkcje.oo()
                                 MsgBox(col(10).Trim & "   " & col(11).Trim)
@@ -540,7 +540,7 @@ Public Class Form1
                         End Try
                         ' A product whose column failed to parse is not added, so the lines
                         ' that name it take unit and rate from the line itself.
-                        Plik_Towarow.DodajTowar(Fv)
+                        Plik_Towarow.DodajTowar(towar)
                     Next
                     Application.DoEvents()
                     Exit For
@@ -570,8 +570,8 @@ Public Class Form1
                 If _Dokumnety_do_odczytania.IndexOf(_bb.Split("^")(0).Trim.ToUpper) > -1 Then
 
 
-                    Dim startNaglowka As Integer = InStr(_bb, "[ZAWARTOSC]")
-                    Dim Naglo() As String = Mid(_bb, 1, startNaglowka).Trim.Split("^")
+                    Dim koniecNaglowka As Integer = InStr(_bb, "[ZAWARTOSC]")
+                    Dim Naglo() As String = Mid(_bb, 1, koniecNaglowka).Trim.Split("^")
 
                     Dim p_dokument As New JK_Bibliotekax_4.JK_Struktury.Dokument_HA_Class
                     ' A failing header field ends this Try and leaves the later fields at their
